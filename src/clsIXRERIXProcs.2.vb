@@ -579,7 +579,7 @@ Partial Public Class clsIXRERIXProcs
                                                     dtData.Rows(lRow).Item("ClientFName") & "" = sFName AndAlso _
                                                     dtData.Rows(lRow).Item("ClientLName") & "" = sName AndAlso _
                                                      dtData.Rows(lRow).Item("ClientMI") & "" = sMI AndAlso _
-                                                    funIsAlredyLinked("Client", QBProj.ListID.GetValue) = False Then
+                                                    funIsAlredyLinked("Project", QBProj.ListID.GetValue) = False Then
                                                     sSQL = "UPDATE Project SET QBLinkID = '" & _
                                                         QBProj.ListID.GetValue.Replace("'", "''") & "' WHERE ProjectID = '" & _
                                                         CStr(dtData.Rows(lRow).Item("ProjectID") & "").Replace("'", "''") & "'"
@@ -1070,6 +1070,7 @@ Partial Public Class clsIXRERIXProcs
                                                 clsProcs.funExecuteQuery(sSQL)
                                                 drLinked = LinkedTables.Expense.NewRow()
                                                 With drLinked
+                                                    .Item("Account_Code_ID") = dtData.Rows(lRow).Item("Account_Code_ID")
                                                     .Item("ExpenseID") = dtData.Rows(lRow).Item("ExpID")
                                                     .Item("Description") = dtData.Rows(lRow).Item("ExpDescription")
                                                     If OtherItem.Name IsNot Nothing Then .Item("QBName") = OtherItem.Name.GetValue
@@ -1596,7 +1597,7 @@ Partial Public Class clsIXRERIXProcs
                                                     funIsAlredyLinked("Payment", Payment.TxnID.GetValue) = False Then
                                                 sSQL = "UPDATE TransactionTable SET QBLinkID = '" & _
                                                     Payment.TxnID.GetValue.Replace("'", "''") & "' WHERE TransactionID = '{" & _
-                                                    System.Convert.ToString(dtData.Rows(lRow).Item("TransactionID")).Replace("'", "''") & "}'"
+                                                    System.Convert.ToString(dtData.Rows(lRow).Item("PayID")).Replace("'", "''") & "}'"
                                                 clsProcs.funExecuteQuery(sSQL)
 
                                                 drLinked = LinkedTables.Payment.NewRow()
