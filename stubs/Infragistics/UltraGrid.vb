@@ -1,6 +1,6 @@
 ' Stand-in for Infragistics' UltraGrid (Infragistics.Win.UltraWinGrid), which no registry serves: a
 ' DataGridView bound to a DataTable, with the members that the program calls. Rows are chosen with
-' the mouse (whole rows, several with Ctrl or Shift); nothing is chosen after binding. A cell shows
+' the mouse (whole rows, several with Shift); nothing is chosen after binding. A cell shows
 ' its Text: a date as a short date, a Decimal amount in the currency style and a Double with two
 ' decimals, as the program parses them back.
 

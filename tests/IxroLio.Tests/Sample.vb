@@ -125,13 +125,14 @@ Friend Module Sample
     End Function
 
     ''' <summary>
-    ''' Chooses the rows whose column holds one of the values, and no other.
+    ''' Chooses the rows whose column holds one of the values, and no other, as clicks do: the first
+    ''' of them becomes the current row.
     ''' </summary>
     Friend Sub Choose(ByVal grid As DataGridView, ByVal sColumn As String, ParamArray ByVal values() As String)
         grid.ClearSelection()
-        For Each gridRow As DataGridViewRow In grid.Rows
-            gridRow.Selected = values.Contains(DirectCast(gridRow.DataBoundItem, DataRowView)(sColumn).ToString())
-        Next
+        Dim chosen = grid.Rows.Cast(Of DataGridViewRow)().Where(Function(r) values.Contains(DirectCast(r.DataBoundItem, DataRowView)(sColumn).ToString())).ToList()
+        If chosen.Count > 0 Then grid.CurrentCell = chosen(0).Cells(0)
+        chosen.ForEach(Sub(r) r.Selected = True)
     End Sub
 
     ''' <summary>
