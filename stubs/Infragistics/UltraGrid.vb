@@ -125,12 +125,9 @@ Public Class UltraGridCell
     End Property
 
     ''' <summary>
-    ''' The value; text is taken in the column's type, and empty text is no value.
+    ''' Sets the value; text is taken in the column's type, and empty text is no value.
     ''' </summary>
-    Public Property Value As Object
-        Get
-            Return Row(Key)
-        End Get
+    Public WriteOnly Property Value As Object
         Set(ByVal value As Object)
             If TypeOf value Is String AndAlso CStr(value) = "" AndAlso Row.Table.Columns(Key).DataType IsNot GetType(String) Then value = DBNull.Value
             Row(Key) = value
