@@ -12,7 +12,7 @@ Public Class frmMainQBLink
 
     Private Shared m_DefInstance As frmMainQBLink
 
-    Friend WithEvents cboModule As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 150}
+    Friend cboModule As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 150}
     Friend chkAutoMatch As New CheckBox With {.Text = "Auto-match", .AutoSize = True}
     Friend WithEvents btnFetch As New Button With {.Text = "Fetch"}
     Friend WithEvents btnLink As New Button With {.Text = "Link"}
