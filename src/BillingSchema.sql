@@ -1,8 +1,8 @@
 -- The billing database, in SQLite's form, with the tables and columns that the program's
--- statements use. Employee, Client, Activity, Expense, TimeEntry and TransactionTable are the
--- same records under the names that auto-match and funIsAlredyLinked use: views over the tables,
--- whose triggers store a link in the table it is read from. Project serves both, by its
--- ProjectID column.
+-- statements use. Employee, Client, Project, Activity, Expense, TimeEntry and TransactionTable are
+-- the same records under the names that auto-match and funIsAlredyLinked use: views over the
+-- tables, whose triggers store a link in the table it is read from. Project serves both: its
+-- projects by project_id, and its projects and phases by ProjectID.
 
 CREATE TABLE contact (
     contact_id      TEXT PRIMARY KEY,
@@ -43,9 +43,8 @@ CREATE TABLE user_contact (
     QBLinkID        TEXT
 );
 
-CREATE TABLE Project (
+CREATE TABLE project_table (
     project_id      TEXT PRIMARY KEY,
-    ProjectID       TEXT GENERATED ALWAYS AS (project_id),
     project_name    TEXT,
     project_number  TEXT,
     contact_id      TEXT REFERENCES contact,
@@ -55,7 +54,7 @@ CREATE TABLE Project (
 
 CREATE TABLE project_phase (
     project_phase_id TEXT PRIMARY KEY,
-    project_id      TEXT REFERENCES Project,
+    project_id      TEXT REFERENCES project_table,
     phase_name      TEXT,
     flag_active     BIT,
     QBLinkID        TEXT
@@ -97,7 +96,7 @@ CREATE TABLE time_expense (
 CREATE TABLE invoice (
     invoice_id      TEXT PRIMARY KEY,
     invoice_number  TEXT,
-    project_id      TEXT REFERENCES Project,
+    project_id      TEXT REFERENCES project_table,
     create_date     DATETIME,
     invoice_date    DATETIME,
     time_amount     DOUBLE,
@@ -133,6 +132,19 @@ CREATE VIEW Client AS
 CREATE TRIGGER Client_Update INSTEAD OF UPDATE OF QBLinkID ON Client
 BEGIN
     UPDATE contact SET QBLinkID = NEW.QBLinkID WHERE contact_id = OLD.ClientID;
+END;
+
+-- A phase's row has no project_id, client or status, so only the statements by ProjectID or
+-- QBLinkID see it.
+CREATE VIEW Project AS
+    SELECT project_id, project_id AS ProjectID, project_name, project_number, contact_id, status, QBLinkID FROM project_table
+    UNION ALL
+    SELECT NULL, project_phase_id, NULL, NULL, NULL, NULL, QBLinkID FROM project_phase;
+
+CREATE TRIGGER Project_Update INSTEAD OF UPDATE OF QBLinkID ON Project
+BEGIN
+    UPDATE project_table SET QBLinkID = NEW.QBLinkID WHERE project_id = OLD.project_id;
+    UPDATE project_phase SET QBLinkID = NEW.QBLinkID WHERE OLD.project_id IS NULL AND project_phase_id = OLD.ProjectID;
 END;
 
 CREATE VIEW Activity AS

@@ -32,16 +32,18 @@ INSERT INTO user_table (user_id, contact_id, user_logon, status, QBLinkID) VALUE
 INSERT INTO USER_HR (user_id, QBLinkID) VALUES ('U1', 'E-1'), ('U2', NULL), ('U3', NULL);
 INSERT INTO user_contact (user_id, QBLinkID) VALUES ('U1', 'E-1'), ('U2', NULL), ('U3', NULL);
 
-INSERT INTO Project (project_id, project_name, project_number, contact_id, status, QBLinkID) VALUES
+INSERT INTO project_table (project_id, project_name, project_number, contact_id, status, QBLinkID) VALUES
     ('P1', 'Tower', '2026-01', 'C1', 'Active', 'CU-10'),
     ('P2', 'Bridge', '2026-02', 'C2', 'Active', NULL),
     ('P3', 'Annex', '2026-03', 'C3', 'Active', NULL),
     ('P9', 'Standard', 'T-01', 'C1', 'Template', NULL);
 
--- Phase PH2 bears its project's name: it would auto-match the job that P1 is linked to.
+-- Phase PH2 bears its project's name: it would auto-match the job that P1 is linked to. Phase PH3
+-- auto-matches a job of its own.
 INSERT INTO project_phase (project_phase_id, project_id, phase_name, flag_active, QBLinkID) VALUES
     ('PH1', 'P1', 'Design', 1, 'CU-12'),
-    ('PH2', 'P1', 'Tower', 1, NULL);
+    ('PH2', 'P1', 'Tower', 1, NULL),
+    ('PH3', 'P2', 'Deck', 1, NULL);
 
 INSERT INTO pref_job_codes (pref_job_code_id, description, active_flag, QBLinkID) VALUES
     ('DESIGN', 'Design work', 1, 'IS-1'),

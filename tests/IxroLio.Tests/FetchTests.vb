@@ -3,7 +3,7 @@ Public Class FetchTests
     <Theory>
     <InlineData("Employee", "U1:E-1", "U2,U3", "E-2,E-3,E-4")>
     <InlineData("Client", "C1:CU-1", "C2,C3", "CU-2,CU-3,CU-4")>
-    <InlineData("Project", "P1:CU-10,PH1:CU-12", "P2,P3,PH2", "CU-11,CU-13,CU-14")>
+    <InlineData("Project", "P1:CU-10,PH1:CU-12", "P2,P3,PH2,PH3", "CU-11,CU-13,CU-14,CU-15")>
     <InlineData("Vendor", "V1:VE-1", "V2,V3", "VE-2,VE-3,VE-4")>
     <InlineData("Activity", "DESIGN:IS-1", "DRAFT,PJ-1,SURVEY", "IS-2,IS-3,IS-4")>
     <InlineData("Expense", "AC1:OC-1", "AC2,AC3", "OC-2,OC-3,OC-4")>
@@ -26,7 +26,7 @@ Public Class FetchTests
     <Theory>
     <InlineData("Employee", "U1:E-1,U2:E-2")>
     <InlineData("Client", "C1:CU-1,C2:CU-2")>
-    <InlineData("Project", "P1:CU-10,P2:CU-11,PH1:CU-12")>
+    <InlineData("Project", "P1:CU-10,P2:CU-11,PH1:CU-12,PH3:CU-15")>
     <InlineData("Vendor", "V1:VE-1,V2:VE-2")>
     <InlineData("Activity", "DESIGN:IS-1,DRAFT:IS-2")>
     <InlineData("Expense", "AC1:OC-1,AC2:OC-2")>
@@ -90,6 +90,7 @@ Public Class FetchTests
                        Assert.False(clsIXRERIXProcs.funIsAlredyLinked("Employee", "VE-1"))
                        Assert.True(clsIXRERIXProcs.funIsAlredyLinked("Client", "CU-1"))
                        Assert.True(clsIXRERIXProcs.funIsAlredyLinked("Project", "CU-10"))
+                       Assert.True(clsIXRERIXProcs.funIsAlredyLinked("Project", "CU-12"))
                        Assert.True(clsIXRERIXProcs.funIsAlredyLinked("Activity", "IS-1"))
                        Assert.True(clsIXRERIXProcs.funIsAlredyLinked("Expense", "OC-1"))
                        Assert.True(clsIXRERIXProcs.funIsAlredyLinked("TimeEntry", "TT-1"))
