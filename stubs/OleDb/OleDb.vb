@@ -38,14 +38,26 @@ Namespace Global.System.Data.OleDb
     End Class
 
     Public Class OleDbDataAdapter
-        Private ReadOnly Sqlite As SqliteDataAdapter
+        Private ReadOnly Sqlite As SqliteCommand
 
         Public Sub New(ByVal selectCommandText As String, ByVal selectConnection As OleDbConnection)
-            Sqlite = New SqliteDataAdapter(New OleDbCommand(selectCommandText, selectConnection).Sqlite)
+            Sqlite = New OleDbCommand(selectCommandText, selectConnection).Sqlite
         End Sub
 
+        ' Each row keeps its own value: SqliteDataAdapter would type a column with no declared type
+        ' (an expression) from the first row's value and convert every later row to it.
         Public Function Fill(ByVal dataTable As DataTable) As Integer
-            Return Sqlite.Fill(dataTable)
+            Using reader As SqliteDataReader = Sqlite.ExecuteReader()
+                For iField As Integer = 0 To reader.FieldCount - 1
+                    dataTable.Columns.Add(reader.GetName(iField), GetType(Object))
+                Next
+                While reader.Read()
+                    Dim values(reader.FieldCount - 1) As Object
+                    reader.GetValues(values)
+                    dataTable.Rows.Add(values)
+                End While
+            End Using
+            Return dataTable.Rows.Count
         End Function
 
         Public Sub Dispose()

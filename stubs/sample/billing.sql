@@ -71,5 +71,5 @@ INSERT INTO invoice (invoice_id, invoice_number, project_id, create_date, invoic
 
 INSERT INTO transaction_table (trans_id, contact_id, transaction_date, clc_payment, clc_credit, clc_retainer, QBLinkID) VALUES
     ('PAY1', 'C1', '2026-02-10', 400, NULL, NULL, 'RP-1'),
-    ('PAY2', 'C1', '2026-02-20', 650, NULL, NULL, NULL),
+    ('PAY2', 'C1', '2026-02-20', 650.5, NULL, NULL, NULL),
     ('PAY3', 'C3', '2026-03-05', NULL, NULL, 250, NULL);

@@ -43,6 +43,18 @@ Public Class FetchTests
     End Sub
 
     <Fact>
+    Public Sub PaymentAmountsKeepTheirCentsAfterAPaymentWithNoAmount()
+        Sample.Run(Sub()
+                       Dim frm = Sample.Window()
+                       Sample.Execute("UPDATE transaction_table SET clc_payment = NULL WHERE trans_id = 'PAY1'")
+                       Sample.Fetch(frm, "Payment", True)
+                       Assert.Equal("PAY1:RP-1,PAY2:RP-2", Sample.Shown(frm.grdLinked))
+                       Assert.Equal(650.5D, DirectCast(frm.grdLinked.DataSource, DataTable).Select("PayID = 'PAY2'")(0)("Amount"))
+                       Assert.Equal("RP-2", Sample.Stored("transaction_table", "trans_id", "PAY2"))
+                   End Sub)
+    End Sub
+
+    <Fact>
     Public Sub CancelStopsTheFetchAndClosesTheProgressWindow()
         Sample.Run(Sub()
                        Dim frm = Sample.Window()
