@@ -2,7 +2,7 @@
 -- statements use. Employee, Client, Project, Activity, Expense, TimeEntry and TransactionTable are
 -- the same records under the names that auto-match and funIsAlredyLinked use: views over the
 -- tables, whose triggers store a link in the table it is read from. Project serves both: its
--- projects by project_id, and its projects and phases by ProjectID.
+-- projects by project_id and ProjectID, and the phases' links too, for funIsAlredyLinked.
 
 CREATE TABLE contact (
     contact_id      TEXT PRIMARY KEY,
@@ -114,7 +114,8 @@ CREATE TABLE transaction_table (
     QBLinkID        TEXT
 );
 
--- Employees (IsSub 0) are users; vendors (IsSub -1) are contacts, linked through qb_id.
+-- Employees (IsSub 0) are users; vendors (IsSub -1) are contacts, linked through qb_id, which
+-- Link and auto-match write in contact.
 CREATE VIEW Employee AS
     SELECT user_id AS EmployeeID, 0 AS IsSub, QBLinkID FROM user_table
     UNION ALL
@@ -123,7 +124,6 @@ CREATE VIEW Employee AS
 CREATE TRIGGER Employee_Update INSTEAD OF UPDATE OF QBLinkID ON Employee
 BEGIN
     UPDATE user_table SET QBLinkID = NEW.QBLinkID WHERE OLD.IsSub = 0 AND user_id = OLD.EmployeeID;
-    UPDATE contact SET qb_id = NEW.QBLinkID WHERE OLD.IsSub = -1 AND contact_id = OLD.EmployeeID;
 END;
 
 CREATE VIEW Client AS
@@ -134,17 +134,16 @@ BEGIN
     UPDATE contact SET QBLinkID = NEW.QBLinkID WHERE contact_id = OLD.ClientID;
 END;
 
--- A phase's row has no project_id, client or status, so only the statements by ProjectID or
--- QBLinkID see it.
+-- A phase's row holds only its link, so only funIsAlredyLinked sees it; Link and auto-match
+-- write a phase's link in project_phase.
 CREATE VIEW Project AS
     SELECT project_id, project_id AS ProjectID, project_name, project_number, contact_id, status, QBLinkID FROM project_table
     UNION ALL
-    SELECT NULL, project_phase_id, NULL, NULL, NULL, NULL, QBLinkID FROM project_phase;
+    SELECT NULL, NULL, NULL, NULL, NULL, NULL, QBLinkID FROM project_phase;
 
 CREATE TRIGGER Project_Update INSTEAD OF UPDATE OF QBLinkID ON Project
 BEGIN
     UPDATE project_table SET QBLinkID = NEW.QBLinkID WHERE project_id = OLD.project_id;
-    UPDATE project_phase SET QBLinkID = NEW.QBLinkID WHERE OLD.project_id IS NULL AND project_phase_id = OLD.ProjectID;
 END;
 
 CREATE VIEW Activity AS

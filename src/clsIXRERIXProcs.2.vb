@@ -583,6 +583,11 @@ Partial Public Class clsIXRERIXProcs
                                                     sSQL = "UPDATE Project SET QBLinkID = '" & _
                                                         QBProj.ListID.GetValue.Replace("'", "''") & "' WHERE ProjectID = '" & _
                                                         CStr(dtData.Rows(lRow).Item("ProjectID") & "").Replace("'", "''") & "'"
+                                                    ' A phase's link goes to its own table, by
+                                                    ' project_phase_id, as Link stores it.
+                                                    If dtData.Rows(lRow).Item("isPhase") = 1 Then sSQL = "UPDATE project_phase SET QBLinkID = '" & _
+                                                        QBProj.ListID.GetValue.Replace("'", "''") & "' WHERE project_phase_id = '" & _
+                                                        CStr(dtData.Rows(lRow).Item("ProjectID") & "").Replace("'", "''") & "'"
                                                     clsProcs.funExecuteQuery(sSQL)
                                                     drLinked = LinkedTables.Project.NewRow()
                                                     With drLinked
@@ -766,8 +771,8 @@ Partial Public Class clsIXRERIXProcs
                                                 dtData.Rows(lRow).Item("EmpLName") & "" = sLName AndAlso _
                                                  dtData.Rows(lRow).Item("EmpMI") & "" = sMI AndAlso _
                                                 funIsAlredyLinked("Vendor", Vendor.ListID.GetValue) = False Then
-                                                sSQL = "UPDATE Employee SET QBLinkID = '" & _
-                                                    Vendor.ListID.GetValue.Replace("'", "''") & "' WHERE EmployeeID = '" & _
+                                                sSQL = "UPDATE contact SET qb_id = '" & _
+                                                    Vendor.ListID.GetValue.Replace("'", "''") & "' WHERE contact_id = '" & _
                                                     CStr(dtData.Rows(lRow).Item("EmployeeID") & "").Replace("'", "''") & "'"
                                                 clsProcs.funExecuteQuery(sSQL)
                                                 drLinked = LinkedTables.Vendor.NewRow()
@@ -924,7 +929,7 @@ Partial Public Class clsIXRERIXProcs
                                             If clsProgress.funGetCancelStatus() = True Then Exit For
                                             Dim ItemService As IItemServiceRet = qbItemServiceList.GetAt(lRowQB)
                                             If ItemService.Name Is Nothing Then sName = "" Else sName = ItemService.Name.GetValue
-                                            If dtData.Rows(lRow).Item("ActivityID") & "" = sName AndAlso _
+                                            If dtData.Rows(lRow).Item("ActivityDescription") & "" = sName AndAlso _
                                                     funIsAlredyLinked("Activity", ItemService.ListID.GetValue) = False Then
                                                 sSQL = "UPDATE Activity SET QBLinkID = '" & _
                                                     ItemService.ListID.GetValue.Replace("'", "''") & "' WHERE ActivityID = '" & _
