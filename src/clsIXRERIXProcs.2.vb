@@ -92,7 +92,7 @@ Partial Public Class clsIXRERIXProcs
                                 "CASE WHEN status = 'Active' THEN 1 ELSE 0 END As IsActive " & _
                                "From ([user_table] INNER JOIN Contact ON [user_table].contact_id = Contact.contact_id) LEFT JOIN address " & _
                                 "ON contact.contact_id=address.contact_id AND mailing_flag = 1 " & _
-                                "WHERE contact_type NOT IN (" & sUserType & ") OR Contact_type IS NULL AND (user_table.user_logon<>'FromQB' AND user_table.user_logon<>'QBExpense')"
+                                "WHERE (contact_type NOT IN (" & sUserType & ") OR Contact_type IS NULL) AND (user_table.user_logon<>'FromQB' AND user_table.user_logon<>'QBExpense')"
 
                         daUserData = New OleDb.OleDbDataAdapter(sSQL, [Global].Connection)
                         daUserData.Fill(dtData)
