@@ -87,8 +87,8 @@ Partial Public Class clsIXRERIXProcs
 
 
         Catch ex As Exception
-            ' An exception returns Nothing without showing a message, unlike a failed status. An
-            ' empty list, a failed query and an exception all look the same to the caller.
+            ' An exception is shown, as a failed status is, and returns Nothing.
+            clsProcs.subExceptionHandler(ex, True)
             Return Nothing
         End Try
 
@@ -127,6 +127,7 @@ Partial Public Class clsIXRERIXProcs
             End If
 
         Catch ex As Exception
+            clsProcs.subExceptionHandler(ex, True)
             Return Nothing
         End Try
 
@@ -164,6 +165,7 @@ Partial Public Class clsIXRERIXProcs
             End If
 
         Catch ex As Exception
+            clsProcs.subExceptionHandler(ex, True)
             Return Nothing
         End Try
 
@@ -201,6 +203,7 @@ Partial Public Class clsIXRERIXProcs
             End If
 
         Catch ex As Exception
+            clsProcs.subExceptionHandler(ex, True)
             Return Nothing
         End Try
 
@@ -238,6 +241,7 @@ Partial Public Class clsIXRERIXProcs
             End If
 
         Catch ex As Exception
+            clsProcs.subExceptionHandler(ex, True)
             Return Nothing
         End Try
 
@@ -275,6 +279,7 @@ Partial Public Class clsIXRERIXProcs
             End If
 
         Catch ex As Exception
+            clsProcs.subExceptionHandler(ex, True)
             Return Nothing
         End Try
 
@@ -312,6 +317,7 @@ Partial Public Class clsIXRERIXProcs
             End If
 
         Catch ex As Exception
+            clsProcs.subExceptionHandler(ex, True)
             Return Nothing
         End Try
 
@@ -349,6 +355,7 @@ Partial Public Class clsIXRERIXProcs
             End If
 
         Catch ex As Exception
+            clsProcs.subExceptionHandler(ex, True)
             Return Nothing
         End Try
 

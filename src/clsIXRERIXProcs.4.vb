@@ -316,6 +316,7 @@ Partial Public Class clsIXRERIXProcs
             Next i_DelRow
 
         Catch ex As Exception
+            clsProcs.subExceptionHandler(ex, True)
             blnCompleted = False
         End Try
 

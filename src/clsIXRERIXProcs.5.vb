@@ -246,7 +246,8 @@ Partial Public Class clsIXRERIXProcs
 
         Catch ex As Exception
             ' Returns False for any exception thrown while building the SQL, running it, adding
-            ' the row, parsing amounts or deleting rows.
+            ' the row, parsing amounts or deleting rows, and the failure is shown.
+            clsProcs.subExceptionHandler(ex, True)
             bResult = False
         End Try
 
