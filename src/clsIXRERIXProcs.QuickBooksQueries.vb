@@ -13,18 +13,16 @@ Partial Public Class clsIXRERIXProcs
         ' A missing Subtotal, AppliedAmount or BalanceRemaining counts as zero rather than raising
         ' an error.
         Dim dbInvoiceAmount As Double = 0
-        Dim dbAppliedAmount As Double = 0
         Dim dbRemainingAmount As Double = 0
 
         If Not objInvoiceRet.Subtotal Is Nothing Then
             dbInvoiceAmount = objInvoiceRet.Subtotal.GetValue
             ' Remaining starts at minus the subtotal, so the subtotal drops out of the final sum
-            ' at 37.
+            ' below.
             dbRemainingAmount = -1 * objInvoiceRet.Subtotal.GetValue
         End If
 
         If Not objInvoiceRet.AppliedAmount Is Nothing Then
-            dbAppliedAmount = -1 * objInvoiceRet.AppliedAmount.GetValue
             ' This subtracts the applied amount from the running total. An AppliedAmount of -40
             ' therefore adds 40.
             dbRemainingAmount = dbRemainingAmount + (-1 * objInvoiceRet.AppliedAmount.GetValue)
@@ -34,13 +32,10 @@ Partial Public Class clsIXRERIXProcs
             dbRemainingAmount = dbRemainingAmount + objInvoiceRet.BalanceRemaining.GetValue
         End If
 
-        Dim dbTempInvoiceAmount As Double
-        ' The subtotal is added here and was subtracted at 24, so the two cancel. The result is
+        ' The subtotal is added here and was subtracted above, so the two cancel. The result is
         ' always BalanceRemaining minus AppliedAmount. For example, subtotal 100, applied -40 and
         ' balance 60 give 100 + (-100 + 40 + 60) = 100.
-        dbTempInvoiceAmount = dbInvoiceAmount + dbRemainingAmount
-
-        Return dbTempInvoiceAmount
+        Return dbInvoiceAmount + dbRemainingAmount
 
     End Function
 
