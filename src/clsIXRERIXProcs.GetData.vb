@@ -22,18 +22,18 @@ Partial Public Class clsIXRERIXProcs
         Dim dtData As New DataTable                                'Data Table
         ' Starts True and is cleared only in Catch. An empty table, a cancelled run or a Nothing
         ' list from the company file all leave it True.
-        Dim bHaveData As Boolean = True                                   'Flag to indicate that there are unmatched records
+        Dim bCompleted As Boolean = True                                  'Flag to indicate that the run ended without an error
 
         Dim lRow As Long                                                'Loop Index - Data
         Dim lRowQB As Long                                              'Loop Index - QuickBooks
         Dim lRowMax As Long                                             'Maximum index of data records
-        Dim lRowQBMax As Long                                           'Maximum array index
 
         Dim bFound As Boolean                                           'Flag to indicate match
 
         Dim sSQL As String
         Dim sUserType As String
         Dim sName As String
+        Dim sQBLinkID As String                                         'Stored link ID cache
         Dim sFName As String                                            'First Name cache
         Dim sLName As String                                            'Last Name cache
         Dim sMI As String                                               'Middle Initial cache
@@ -119,14 +119,14 @@ Partial Public Class clsIXRERIXProcs
                                 ' Concatenating "" turns DBNull into an empty string, so a null
                                 ' link ID and a blank one are both treated as unlinked.
                                 If dtData.Rows(lRow).Item("QBLinkID") & "" <> "" Then                     ' If row is already linked do not check unliked rows
-                                    sName = dtData.Rows(lRow).Item("QBLinkID") & ""                    'For speed sake, create some cache variables
+                                    sQBLinkID = dtData.Rows(lRow).Item("QBLinkID") & ""                'For speed sake, create some cache variables
                                     ' Each application row scans the whole list, so the work grows
                                     ' as rows times records. Exit For stops at the first record
                                     ' with an equal ListID.
                                     For lRowQB = 0 To qbEmployeeList.Count - 1
                                         If clsProgress.funGetCancelStatus() = True Then Exit For
                                         Dim Employee As IEmployeeRet = qbEmployeeList.GetAt(lRowQB)
-                                        If sName = Employee.ListID.GetValue Then
+                                        If sQBLinkID = Employee.ListID.GetValue Then
                                             drLinked = LinkedTables.Employee.NewRow()
                                             With drLinked
                                                 .Item("EmployeeID") = dtData.Rows(lRow).Item("EmployeeID")
@@ -306,7 +306,7 @@ Partial Public Class clsIXRERIXProcs
                                 bFound = False
                                 ' As for employees, a null or blank link ID counts as unlinked.
                                 If dtData.Rows(lRow).Item("QBLinkID") & "" <> "" Then                           ' If row is already linked do not check unliked rows
-                                    sName = dtData.Rows(lRow).Item("QBLinkID") & ""                           'For speed sake, create some cache variables
+                                    sQBLinkID = dtData.Rows(lRow).Item("QBLinkID") & ""                       'For speed sake, create some cache variables
                                     For lRowQB = 0 To qbCustomerList.Count - 1
                                         If clsProgress.funGetCancelStatus() = True Then Exit For
                                         Dim Customer As ICustomerRet = qbCustomerList.GetAt(lRowQB)
@@ -315,7 +315,7 @@ Partial Public Class clsIXRERIXProcs
                                         ' and are handled by the Projects case, which reads the
                                         ' same customer list with the opposite test.
                                         If Customer.Sublevel.GetValue = 0 Then
-                                            If sName = Customer.ListID.GetValue Then                            ' Find matching accounts
+                                            If sQBLinkID = Customer.ListID.GetValue Then                        ' Find matching accounts
                                                 drLinked = LinkedTables.Client.NewRow()
                                                 With drLinked
                                                     .Item("ClientID") = dtData.Rows(lRow).Item("ClientID")
@@ -512,7 +512,7 @@ Partial Public Class clsIXRERIXProcs
                                 ' The project's or phase's own QBLinkID is used here, not the
                                 ' client's.
                                 If dtData.Rows(lRow).Item("ProjQBLinkID") & "" <> "" Then                           ' If row is already linked do not check unliked rows
-                                    sName = dtData.Rows(lRow).Item("ProjQBLinkID") & ""                           'For speed sake, create some cache variables
+                                    sQBLinkID = dtData.Rows(lRow).Item("ProjQBLinkID") & ""                       'For speed sake, create some cache variables
                                     For lRowQB = 0 To qbCustomerList.Count - 1
                                         If clsProgress.funGetCancelStatus() = True Then Exit For
                                         Dim QBProj As ICustomerRet = qbCustomerList.GetAt(lRowQB)
@@ -522,7 +522,7 @@ Partial Public Class clsIXRERIXProcs
                                         ' therefore never found by ID and falls through to
                                         ' auto-match or the unlinked table.
                                         If QBProj.Sublevel.GetValue > 0 Then
-                                            If sName = QBProj.ListID.GetValue Then                            ' Find matching accounts
+                                            If sQBLinkID = QBProj.ListID.GetValue Then                        ' Find matching accounts
                                                 drLinked = LinkedTables.Project.NewRow()
                                                 With drLinked
                                                     .Item("ProjectID") = dtData.Rows(lRow).Item("ProjectID")
@@ -559,25 +559,21 @@ Partial Public Class clsIXRERIXProcs
                                             If clsProgress.funGetCancelStatus() = True Then Exit For
                                             Dim QBProj As ICustomerRet = qbCustomerList.GetAt(lRowQB)
                                             If QBProj.Sublevel.GetValue > 0 Then
-                                                ' The cache variables are reused under different
-                                                ' meanings here. sLName holds the job's Name and
-                                                ' sName holds its LastName. The stored link ID that
-                                                ' sName held earlier is not needed after the ID
-                                                ' pass. The test below pairs ProjectName with the
-                                                ' job Name, and the client name parts with the job's
+                                                ' The test below pairs ProjectName with the job's
+                                                ' Name, and the client name parts with the job's
                                                 ' first, middle and last names.
-                                                If QBProj.Name Is Nothing Then sLName = "" Else sLName = QBProj.Name.GetValue
+                                                If QBProj.Name Is Nothing Then sName = "" Else sName = QBProj.Name.GetValue
                                                 If QBProj.FirstName Is Nothing Then sFName = "" Else sFName = QBProj.FirstName.GetValue
                                                 If QBProj.MiddleName Is Nothing Then sMI = "" Else sMI = QBProj.MiddleName.GetValue
-                                                If QBProj.LastName Is Nothing Then sName = "" Else sName = QBProj.LastName.GetValue
+                                                If QBProj.LastName Is Nothing Then sLName = "" Else sLName = QBProj.LastName.GetValue
                                                 ' All four values must be equal, and the comparison
                                                 ' is exact and case-sensitive. A job with no name
                                                 ' part in the company file is compared as an empty
                                                 ' string, so it matches only an application row
                                                 ' whose part is null or blank.
-                                                If dtData.Rows(lRow).Item("ProjectName") & "" = sLName AndAlso _
+                                                If dtData.Rows(lRow).Item("ProjectName") & "" = sName AndAlso _
                                                     dtData.Rows(lRow).Item("ClientFName") & "" = sFName AndAlso _
-                                                    dtData.Rows(lRow).Item("ClientLName") & "" = sName AndAlso _
+                                                    dtData.Rows(lRow).Item("ClientLName") & "" = sLName AndAlso _
                                                      dtData.Rows(lRow).Item("ClientMI") & "" = sMI AndAlso _
                                                     funIsAlredyLinked("Project", QBProj.ListID.GetValue) = False Then
                                                     sSQL = "UPDATE Project SET QBLinkID = '" & _
@@ -724,11 +720,11 @@ Partial Public Class clsIXRERIXProcs
                                 bFound = False
                                 ' A null or blank QB_ID counts as unlinked.
                                 If dtData.Rows(lRow).Item("QBLinkID") & "" <> "" Then                     ' If row is already linked do not check unliked rows
-                                    sName = dtData.Rows(lRow).Item("QBLinkID") & ""                    'For speed sake, create some cache variables
+                                    sQBLinkID = dtData.Rows(lRow).Item("QBLinkID") & ""                'For speed sake, create some cache variables
                                     For lRowQB = 0 To qbVendorList.Count - 1
                                         If clsProgress.funGetCancelStatus() = True Then Exit For
                                         Dim Vendor As IVendorRet = qbVendorList.GetAt(lRowQB)
-                                        If sName = Vendor.ListID.GetValue Then
+                                        If sQBLinkID = Vendor.ListID.GetValue Then
                                             drLinked = LinkedTables.Vendor.NewRow()
                                             With drLinked
                                                 .Item("VendorID") = dtData.Rows(lRow).Item("EmployeeID")
@@ -901,11 +897,11 @@ Partial Public Class clsIXRERIXProcs
                                 ' A null or blank link ID goes on to auto-match when it is on, or
                                 ' else to the unlinked table.
                                 If dtData.Rows(lRow).Item("QBLinkID") & "" <> "" Then                     ' If row is already linked do not check unliked rows
-                                    sName = dtData.Rows(lRow).Item("QBLinkID") & ""                    'For speed sake, create some cache variables
+                                    sQBLinkID = dtData.Rows(lRow).Item("QBLinkID") & ""                'For speed sake, create some cache variables
                                     For lRowQB = 0 To qbItemServiceList.Count - 1
                                         If clsProgress.funGetCancelStatus() = True Then Exit For
                                         Dim ItemService As IItemServiceRet = qbItemServiceList.GetAt(lRowQB)
-                                        If sName = ItemService.ListID.GetValue Then
+                                        If sQBLinkID = ItemService.ListID.GetValue Then
                                             drLinked = LinkedTables.Activity.NewRow()
                                             With drLinked
                                                 .Item("ActivityID") = dtData.Rows(lRow).Item("ActivityID")
@@ -1040,11 +1036,11 @@ Partial Public Class clsIXRERIXProcs
                                 ' A null or blank link ID goes on to auto-match when it is on, or
                                 ' else to the unlinked table.
                                 If dtData.Rows(lRow).Item("QBLinkID") & "" <> "" Then                     ' If row is already linked do not check unliked rows
-                                    sName = dtData.Rows(lRow).Item("QBLinkID") & ""                    'For speed sake, create some cache variables
+                                    sQBLinkID = dtData.Rows(lRow).Item("QBLinkID") & ""                'For speed sake, create some cache variables
                                     For lRowQB = 0 To qbOtherChargeItemList.Count - 1
                                         If clsProgress.funGetCancelStatus() = True Then Exit For
                                         Dim OtherItem As IItemOtherChargeRet = qbOtherChargeItemList.GetAt(lRowQB)
-                                        If sName = OtherItem.ListID.GetValue Then
+                                        If sQBLinkID = OtherItem.ListID.GetValue Then
                                             drLinked = LinkedTables.Expense.NewRow()
                                             With drLinked
                                                 .Item("Account_Code_ID") = dtData.Rows(lRow).Item("Account_Code_ID")
@@ -1186,13 +1182,13 @@ Partial Public Class clsIXRERIXProcs
                                 ' A null or blank link ID counts as unlinked and goes straight to
                                 ' the unlinked table.
                                 If dtData.Rows(lRow).Item("QBLinkID") & "" <> "" Then                     ' If row is already linked do not check unliked rows
-                                    sName = dtData.Rows(lRow).Item("QBLinkID") & ""                    'For speed sake, create some cache variables
+                                    sQBLinkID = dtData.Rows(lRow).Item("QBLinkID") & ""                'For speed sake, create some cache variables
                                     For lRowQB = 0 To qbTimeList.Count - 1
                                         If clsProgress.funGetCancelStatus() = True Then Exit For
                                         Dim TimeEntry As ITimeTrackingRet = qbTimeList.GetAt(lRowQB)
                                         ' Time records are transactions, so the stored QBLinkID is
                                         ' compared with TxnID and not ListID.
-                                        If sName = TimeEntry.TxnID.GetValue Then
+                                        If sQBLinkID = TimeEntry.TxnID.GetValue Then
                                             drLinked = LinkedTables.TimeEntry.NewRow()
                                             With drLinked
                                                 ' TEID is converted to a string so that the linked
@@ -1347,11 +1343,11 @@ Partial Public Class clsIXRERIXProcs
                                 ' A null or blank link ID goes on to auto-match when it is on, or
                                 ' else to the unlinked table.
                                 If dtData.Rows(lRow).Item("QBLinkID") & "" <> "" Then                     ' If row is already linked do not check unliked rows
-                                    sName = dtData.Rows(lRow).Item("QBLinkID") & ""                    'For speed sake, create some cache variables
+                                    sQBLinkID = dtData.Rows(lRow).Item("QBLinkID") & ""                'For speed sake, create some cache variables
                                     For lRowQB = 0 To qbInvoiceList.Count - 1
                                         If clsProgress.funGetCancelStatus() = True Then Exit For
                                         Dim Invoice As IInvoiceRet = qbInvoiceList.GetAt(lRowQB)
-                                        If sName = Invoice.TxnID.GetValue Then
+                                        If sQBLinkID = Invoice.TxnID.GetValue Then
                                             drLinked = LinkedTables.Invoice.NewRow()
                                             With drLinked
                                                 .Item("TransactionID") = System.Convert.ToString(dtData.Rows(lRow).Item("TransactionID"))
@@ -1385,16 +1381,16 @@ Partial Public Class clsIXRERIXProcs
                                         For lRowQB = 0 To qbInvoiceList.Count - 1
                                             If clsProgress.funGetCancelStatus() = True Then Exit For
                                             Dim Invoice As IInvoiceRet = qbInvoiceList.GetAt(lRowQB)
-                                            Dim sSubtotal As Double, iDate As DateTime
+                                            Dim dbSubtotal As Double, dtmDate As DateTime
                                             ' A missing Subtotal counts as 0, so it can match an
                                             ' application invoice whose service amount is null or
                                             ' 0.
-                                            If Invoice.Subtotal Is Nothing Then sSubtotal = 0.0 Else sSubtotal = Invoice.Subtotal.GetValue
+                                            If Invoice.Subtotal Is Nothing Then dbSubtotal = 0.0 Else dbSubtotal = Invoice.Subtotal.GetValue
                                             ' A missing TxnDate becomes the current time. Now is
                                             ' read separately for each side, so a record with no
                                             ' date practically never equals the application row's
                                             ' date.
-                                            If Invoice.TxnDate Is Nothing Then iDate = Now Else iDate = Invoice.TxnDate.GetValue
+                                            If Invoice.TxnDate Is Nothing Then dtmDate = Now Else dtmDate = Invoice.TxnDate.GetValue
                                             ' An invoice is auto-matched only when service amount
                                             ' equals Subtotal, invoice amount equals
                                             ' funGetInvoiceAmount, and invoice date equals
@@ -1402,9 +1398,9 @@ Partial Public Class clsIXRERIXProcs
                                             ' day. Null amounts count as 0 on both sides, so an
                                             ' invoice with no amounts can match a record with no
                                             ' Subtotal.
-                                            If Convert.ToDouble(IIf(IsDBNull(dtData.Rows(lRow).Item("ServiceAmt")), 0, dtData.Rows(lRow).Item("ServiceAmt"))) = sSubtotal AndAlso _
+                                            If Convert.ToDouble(IIf(IsDBNull(dtData.Rows(lRow).Item("ServiceAmt")), 0, dtData.Rows(lRow).Item("ServiceAmt"))) = dbSubtotal AndAlso _
                                                     Convert.ToDouble(IIf(IsDBNull(dtData.Rows(lRow).Item("TransactionInvBillAmt")), 0, dtData.Rows(lRow).Item("TransactionInvBillAmt"))) = funGetInvoiceAmount(Invoice) AndAlso _
-                                                    Convert.ToDateTime(IIf(IsDBNull(dtData.Rows(lRow).Item("InvoiceDate")), Now, dtData.Rows(lRow).Item("InvoiceDate"))) = iDate AndAlso Not Invoice.CustomerRef Is Nothing AndAlso _
+                                                    Convert.ToDateTime(IIf(IsDBNull(dtData.Rows(lRow).Item("InvoiceDate")), Now, dtData.Rows(lRow).Item("InvoiceDate"))) = dtmDate AndAlso Not Invoice.CustomerRef Is Nothing AndAlso _
                                                     (Invoice.CustomerRef.ListID.GetValue = dtData.Rows(lRow).Item("ProjectQBLinkID") & "" Or _
                                                     Invoice.CustomerRef.ListID.GetValue = dtData.Rows(lRow).Item("ClientQBLinkID") & "") AndAlso _
                                                     funIsAlredyLinked("Invoice", Invoice.TxnID.GetValue) = False Then
@@ -1536,14 +1532,14 @@ Partial Public Class clsIXRERIXProcs
                                 ' A null or blank link ID goes on to auto-match when it is on, or
                                 ' else to the unlinked table.
                                 If dtData.Rows(lRow).Item("QBLinkID") & "" <> "" Then                     ' If row is already linked do not check unliked rows
-                                    sName = dtData.Rows(lRow).Item("QBLinkID") & ""                    'For speed sake, create some cache variables
+                                    sQBLinkID = dtData.Rows(lRow).Item("QBLinkID") & ""                'For speed sake, create some cache variables
                                     For lRowQB = 0 To qbPaymentList.Count - 1
                                         If clsProgress.funGetCancelStatus() = True Then Exit For
                                         Dim Payment As IReceivePaymentRet = qbPaymentList.GetAt(lRowQB)
                                         ' Transactions are identified by TxnID, not ListID, so the
                                         ' stored QBLinkID of a payment must hold the payment's
                                         ' TxnID.
-                                        If sName = Payment.TxnID.GetValue Then
+                                        If sQBLinkID = Payment.TxnID.GetValue Then
                                             drLinked = LinkedTables.Payment.NewRow()
                                             With drLinked
                                                 .Item("PayID") = System.Convert.ToString(dtData.Rows(lRow).Item("PayID"))
@@ -1585,9 +1581,9 @@ Partial Public Class clsIXRERIXProcs
                                         For lRowQB = 0 To qbPaymentList.Count - 1
                                             If clsProgress.funGetCancelStatus() = True Then Exit For
                                             Dim Payment As IReceivePaymentRet = qbPaymentList.GetAt(lRowQB)
-                                            Dim sAmt As Double, iDate As DateTime, sCust As String
-                                            If Payment.TxnDate Is Nothing Then iDate = Now Else iDate = Payment.TxnDate.GetValue
-                                            If Payment.TotalAmount Is Nothing Then sAmt = 0.0 Else sAmt = Payment.TotalAmount.GetValue
+                                            Dim dbAmount As Double, dtmDate As DateTime, sCust As String
+                                            If Payment.TxnDate Is Nothing Then dtmDate = Now Else dtmDate = Payment.TxnDate.GetValue
+                                            If Payment.TotalAmount Is Nothing Then dbAmount = 0.0 Else dbAmount = Payment.TotalAmount.GetValue
                                             ' A payment with no customer compares as an empty
                                             ' string. It can then only match an application row
                                             ' whose client has no QBLinkID.
@@ -1596,8 +1592,8 @@ Partial Public Class clsIXRERIXProcs
                                             ' amount and the client's link ID against the
                                             ' payment's customer ListID. Null date and amount fall
                                             ' back to Now and 0 as in the invoice rule.
-                                            If Convert.ToDateTime(IIf(IsDBNull(dtData.Rows(lRow).Item("PayDate")), Now, dtData.Rows(lRow).Item("PayDate"))) = iDate AndAlso _
-                                                    Convert.ToDouble(IIf(IsDBNull(dtData.Rows(lRow).Item("PayAmt")), 0, dtData.Rows(lRow).Item("PayAmt"))) = sAmt AndAlso _
+                                            If Convert.ToDateTime(IIf(IsDBNull(dtData.Rows(lRow).Item("PayDate")), Now, dtData.Rows(lRow).Item("PayDate"))) = dtmDate AndAlso _
+                                                    Convert.ToDouble(IIf(IsDBNull(dtData.Rows(lRow).Item("PayAmt")), 0, dtData.Rows(lRow).Item("PayAmt"))) = dbAmount AndAlso _
                                                     IIf(IsDBNull(dtData.Rows(lRow).Item("ClientQBLinkID")), "", dtData.Rows(lRow).Item("ClientQBLinkID")) = sCust AndAlso _
                                                     funIsAlredyLinked("Payment", Payment.TxnID.GetValue) = False Then
                                                 sSQL = "UPDATE TransactionTable SET QBLinkID = '" & _
@@ -1694,7 +1690,7 @@ Partial Public Class clsIXRERIXProcs
         Catch ex As Exception                                           'If errors, display message
             ' Any failure ends the whole run: later rows are not processed and the tables keep
             ' only what was added before it.
-            bHaveData = False                                           'Set the flag
+            bCompleted = False                                          'Set the flag
             clsProcs.subExceptionHandler(ex, True)                               'Pass exeption to handler
 
         Finally                                                         'Regardless of success or failure
@@ -1708,7 +1704,7 @@ Partial Public Class clsIXRERIXProcs
 
         ' True unless an exception was caught, including when nothing was found or the run was
         ' cancelled.
-        Return bHaveData                                                'Return value
+        Return bCompleted                                               'Return value
 
     End Function
 
