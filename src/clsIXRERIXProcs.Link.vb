@@ -24,7 +24,7 @@ Partial Public Class clsIXRERIXProcs
         ' True from here on unless an exception reaches Catch.
         bResult = True
 
-        Dim aResult As String
+        Dim aSQLstring As String
         Dim LinkedRow As UltraGridRow
 
         Try
@@ -36,18 +36,18 @@ Partial Public Class clsIXRERIXProcs
                     ' Doubling each single quote keeps the value inside the SQL string literal.
                     ' For example, O'Brien becomes O''Brien. The same rule applies to every key
                     ' and link id placed in a statement below.
-                    aResult = "UPDATE pref_job_codes SET QBLinkID = '" & grdQuickBooksUnLinked.Selected.Rows(0).Cells("QBLinkID").Text.Trim.Replace("'", "''") _
+                    aSQLstring = "UPDATE pref_job_codes SET QBLinkID = '" & grdQuickBooksUnLinked.Selected.Rows(0).Cells("QBLinkID").Text.Trim.Replace("'", "''") _
                             & "' WHERE pref_job_code_id = '" & grdBQUnLinked.Selected.Rows(0).Cells("ActivityID").Text.Trim.Replace("'", "''") & "'"
                     ' The linked-grid row is added only after the database statements. If one
                     ' throws, control goes to Catch and the grid is left unchanged. Statements
                     ' that already ran are not undone here.
-                    clsProcs.funExecuteQuery(aResult)
+                    clsProcs.funExecuteQuery(aSQLstring)
                     ' The same ActivityID is written to both pref_job_codes and project_job_code.
                     ' Whichever table has no row with that id is simply left unmatched by its
                     ' WHERE clause.
-                    aResult = "UPDATE project_job_code SET QBLinkID = '" & grdQuickBooksUnLinked.Selected.Rows(0).Cells("QBLinkID").Text.Trim.Replace("'", "''") _
+                    aSQLstring = "UPDATE project_job_code SET QBLinkID = '" & grdQuickBooksUnLinked.Selected.Rows(0).Cells("QBLinkID").Text.Trim.Replace("'", "''") _
                             & "' WHERE project_job_code_id = '" & grdBQUnLinked.Selected.Rows(0).Cells("ActivityID").Text.Trim.Replace("'", "''") & "'"
-                    clsProcs.funExecuteQuery(aResult)
+                    clsProcs.funExecuteQuery(aSQLstring)
                     ' AddNew appends the row to band 0 of grdLinked. Every cell key set below must
                     ' exist in that band, or the lookup throws and the function returns False
                     ' after the updates have already run.
@@ -62,9 +62,9 @@ Partial Public Class clsIXRERIXProcs
                     End With
 
                 Case mdlDecl.DataModule.Client
-                    aResult = "UPDATE contact SET QBLinkID = '" & grdQuickBooksUnLinked.Selected.Rows(0).Cells("QBLinkID").Text.Trim.Replace("'", "''") _
+                    aSQLstring = "UPDATE contact SET QBLinkID = '" & grdQuickBooksUnLinked.Selected.Rows(0).Cells("QBLinkID").Text.Trim.Replace("'", "''") _
                             & "' WHERE contact_id = '" & grdBQUnLinked.Selected.Rows(0).Cells("ClientID").Text.Trim.Replace("'", "''") & "'"
-                    clsProcs.funExecuteQuery(aResult)
+                    clsProcs.funExecuteQuery(aSQLstring)
                     LinkedRow = grdLinked.DisplayLayout.Bands(0).AddNew
                     With LinkedRow
                         .Cells("ClientID").Value = grdBQUnLinked.Selected.Rows(0).Cells("ClientID").Text.Trim
@@ -83,17 +83,17 @@ Partial Public Class clsIXRERIXProcs
                 Case mdlDecl.DataModule.Employee
                     ' An employee's link is written to three tables, each keyed by user_id. All
                     ' three must run before the grid row is added.
-                    aResult = "UPDATE [USER_Table] SET QBLinkID = '" & grdQuickBooksUnLinked.Selected.Rows(0).Cells("QBLinkID").Text.Trim.Replace("'", "''") _
+                    aSQLstring = "UPDATE [USER_Table] SET QBLinkID = '" & grdQuickBooksUnLinked.Selected.Rows(0).Cells("QBLinkID").Text.Trim.Replace("'", "''") _
                             & "' WHERE user_id = '" & grdBQUnLinked.Selected.Rows(0).Cells("EmployeeID").Text.Trim.Replace("'", "''") & "'"
-                    clsProcs.funExecuteQuery(aResult)
+                    clsProcs.funExecuteQuery(aSQLstring)
 
-                    aResult = "UPDATE [USER_HR] SET QBLinkID = '" & grdQuickBooksUnLinked.Selected.Rows(0).Cells("QBLinkID").Text.Trim.Replace("'", "''") _
+                    aSQLstring = "UPDATE [USER_HR] SET QBLinkID = '" & grdQuickBooksUnLinked.Selected.Rows(0).Cells("QBLinkID").Text.Trim.Replace("'", "''") _
                             & "' WHERE user_id = '" & grdBQUnLinked.Selected.Rows(0).Cells("EmployeeID").Text.Trim.Replace("'", "''") & "'"
-                    clsProcs.funExecuteQuery(aResult)
+                    clsProcs.funExecuteQuery(aSQLstring)
 
-                    aResult = "UPDATE [user_contact] SET QBLinkID = '" & grdQuickBooksUnLinked.Selected.Rows(0).Cells("QBLinkID").Text.Trim.Replace("'", "''") _
+                    aSQLstring = "UPDATE [user_contact] SET QBLinkID = '" & grdQuickBooksUnLinked.Selected.Rows(0).Cells("QBLinkID").Text.Trim.Replace("'", "''") _
                             & "' WHERE user_id = '" & grdBQUnLinked.Selected.Rows(0).Cells("EmployeeID").Text.Trim.Replace("'", "''") & "'"
-                    clsProcs.funExecuteQuery(aResult)
+                    clsProcs.funExecuteQuery(aSQLstring)
 
                     LinkedRow = grdLinked.DisplayLayout.Bands(0).AddNew
                     With LinkedRow
@@ -108,9 +108,9 @@ Partial Public Class clsIXRERIXProcs
                     End With
 
                 Case mdlDecl.DataModule.Expense
-                    aResult = "UPDATE account_code SET QBLinkID = '" & grdQuickBooksUnLinked.Selected.Rows(0).Cells("QBLinkID").Text.Trim.Replace("'", "''") _
+                    aSQLstring = "UPDATE account_code SET QBLinkID = '" & grdQuickBooksUnLinked.Selected.Rows(0).Cells("QBLinkID").Text.Trim.Replace("'", "''") _
                             & "' WHERE account_code_id = '" & grdBQUnLinked.Selected.Rows(0).Cells("Account_Code_ID").Text.Trim.Replace("'", "''") & "'"
-                    clsProcs.funExecuteQuery(aResult)
+                    clsProcs.funExecuteQuery(aSQLstring)
                     LinkedRow = grdLinked.DisplayLayout.Bands(0).AddNew
                     With LinkedRow
                         .Cells("Account_Code_ID").Value = grdBQUnLinked.Selected.Rows(0).Cells("Account_Code_ID").Text.Trim
@@ -121,9 +121,9 @@ Partial Public Class clsIXRERIXProcs
                     End With
 
                 Case mdlDecl.DataModule.Invoice
-                    aResult = "UPDATE invoice SET QBLinkID = '" & grdQuickBooksUnLinked.Selected.Rows(0).Cells("QBLinkID").Text.Trim.Replace("'", "''") _
+                    aSQLstring = "UPDATE invoice SET QBLinkID = '" & grdQuickBooksUnLinked.Selected.Rows(0).Cells("QBLinkID").Text.Trim.Replace("'", "''") _
                             & "' WHERE invoice_id = '" & grdBQUnLinked.Selected.Rows(0).Cells("TransactionID").Text.Trim.Replace("'", "''") & "'"
-                    clsProcs.funExecuteQuery(aResult)
+                    clsProcs.funExecuteQuery(aSQLstring)
                     LinkedRow = grdLinked.DisplayLayout.Bands(0).AddNew
                     With LinkedRow
                         .Cells("TransactionID").Value = grdBQUnLinked.Selected.Rows(0).Cells("TransactionID").Text.Trim
@@ -148,9 +148,9 @@ Partial Public Class clsIXRERIXProcs
                     End With
 
                 Case mdlDecl.DataModule.Payment
-                    aResult = "UPDATE transaction_table SET QBLinkID = '" & grdQuickBooksUnLinked.Selected.Rows(0).Cells("QBLinkID").Text.Trim.Replace("'", "''") _
+                    aSQLstring = "UPDATE transaction_table SET QBLinkID = '" & grdQuickBooksUnLinked.Selected.Rows(0).Cells("QBLinkID").Text.Trim.Replace("'", "''") _
                             & "' WHERE trans_id = '" & grdBQUnLinked.Selected.Rows(0).Cells("PayID").Text.Trim.Replace("'", "''") & "'"
-                    clsProcs.funExecuteQuery(aResult)
+                    clsProcs.funExecuteQuery(aSQLstring)
                     LinkedRow = grdLinked.DisplayLayout.Bands(0).AddNew
                     With LinkedRow
                         .Cells("PayID").Value = grdBQUnLinked.Selected.Rows(0).Cells("PayID").Text.Trim
@@ -168,14 +168,14 @@ Partial Public Class clsIXRERIXProcs
                     End With
 
                 Case mdlDecl.DataModule.Project
-                    aResult = "UPDATE Project SET QBLinkID = '" & grdQuickBooksUnLinked.Selected.Rows(0).Cells("QBLinkID").Text.Trim.Replace("'", "''") _
+                    aSQLstring = "UPDATE Project SET QBLinkID = '" & grdQuickBooksUnLinked.Selected.Rows(0).Cells("QBLinkID").Text.Trim.Replace("'", "''") _
                             & "' WHERE Project_id = '" & grdBQUnLinked.Selected.Rows(0).Cells("ProjectID").Text.Trim.Replace("'", "''") & "'"
-                    clsProcs.funExecuteQuery(aResult)
+                    clsProcs.funExecuteQuery(aSQLstring)
                     ' project_phase is matched on project_phase_id using the same ProjectID value
                     ' that keyed the Project update.
-                    aResult = "UPDATE project_phase SET QBLinkID = '" & grdQuickBooksUnLinked.Selected.Rows(0).Cells("QBLinkID").Text.Trim.Replace("'", "''") _
+                    aSQLstring = "UPDATE project_phase SET QBLinkID = '" & grdQuickBooksUnLinked.Selected.Rows(0).Cells("QBLinkID").Text.Trim.Replace("'", "''") _
                             & "' WHERE project_phase_id = '" & grdBQUnLinked.Selected.Rows(0).Cells("ProjectID").Text.Trim.Replace("'", "''") & "'"
-                    clsProcs.funExecuteQuery(aResult)
+                    clsProcs.funExecuteQuery(aSQLstring)
                     LinkedRow = grdLinked.DisplayLayout.Bands(0).AddNew
                     With LinkedRow
                         .Cells("ProjectID").Value = grdBQUnLinked.Selected.Rows(0).Cells("ProjectID").Text.Trim
@@ -195,9 +195,9 @@ Partial Public Class clsIXRERIXProcs
                     End With
 
                 Case mdlDecl.DataModule.TimeEntry
-                    aResult = "UPDATE time_expense SET QBLinkID = '" & grdQuickBooksUnLinked.Selected.Rows(0).Cells("QBLinkID").Text.Trim.Replace("'", "''") _
+                    aSQLstring = "UPDATE time_expense SET QBLinkID = '" & grdQuickBooksUnLinked.Selected.Rows(0).Cells("QBLinkID").Text.Trim.Replace("'", "''") _
                             & "' WHERE time_expense_id = '" & grdBQUnLinked.Selected.Rows(0).Cells("TEID").Text.Trim.Replace("'", "''") & "'"
-                    clsProcs.funExecuteQuery(aResult)
+                    clsProcs.funExecuteQuery(aSQLstring)
                     LinkedRow = grdLinked.DisplayLayout.Bands(0).AddNew
                     With LinkedRow
                         .Cells("TEID").Value = grdBQUnLinked.Selected.Rows(0).Cells("TEID").Text.Trim
@@ -219,9 +219,9 @@ Partial Public Class clsIXRERIXProcs
                 Case mdlDecl.DataModule.Vendor
                     ' Vendors are stored in the contact table like clients, but the link goes into
                     ' qb_id rather than QBLinkID. The row is keyed by the VendorID cell.
-                    aResult = "UPDATE contact SET qb_id = '" & grdQuickBooksUnLinked.Selected.Rows(0).Cells("QBLinkID").Text.Trim.Replace("'", "''") _
+                    aSQLstring = "UPDATE contact SET qb_id = '" & grdQuickBooksUnLinked.Selected.Rows(0).Cells("QBLinkID").Text.Trim.Replace("'", "''") _
                             & "' WHERE contact_id = '" & grdBQUnLinked.Selected.Rows(0).Cells("VendorID").Text.Trim.Replace("'", "''") & "'"
-                    clsProcs.funExecuteQuery(aResult)
+                    clsProcs.funExecuteQuery(aSQLstring)
                     LinkedRow = grdLinked.DisplayLayout.Bands(0).AddNew
                     With LinkedRow
                         .Cells("VendorID").Value = grdBQUnLinked.Selected.Rows(0).Cells("VendorID").Text.Trim
@@ -258,7 +258,7 @@ Partial Public Class clsIXRERIXProcs
     ''' <summary>
     ''' Check if the selected QBList is already linked to another row in the selected table
     ''' </summary>
-    Friend Shared Function funIsAlredyLinked(ByVal pTablename As String, ByVal pQBLInkID As String) As Boolean
+    Friend Shared Function funIsAlredyLinked(ByVal pTablename As String, ByVal pQBLinkID As String) As Boolean
         ' Starts as True, so only a successful count of zero returns False.
         Dim bResult As Boolean = True
 
@@ -269,28 +269,28 @@ Partial Public Class clsIXRERIXProcs
         ' aSQLstring empty, and that empty string is still passed to funExecuteScalar.
         Select Case pTablename.ToUpper
             Case "CLIENT"
-                aSQLstring = "SELECT Count(*) FROM Client WHERE QBLinkID = '" & Replace(pQBLInkID, "'", "''") & "';"
+                aSQLstring = "SELECT Count(*) FROM Client WHERE QBLinkID = '" & Replace(pQBLinkID, "'", "''") & "';"
             Case "PROJECT"
-                aSQLstring = "SELECT Count(*) FROM Project WHERE QBLinkID = '" & Replace(pQBLInkID, "'", "''") & "';"
+                aSQLstring = "SELECT Count(*) FROM Project WHERE QBLinkID = '" & Replace(pQBLinkID, "'", "''") & "';"
             Case "EMPLOYEE"
                 ' Employees and vendors share the Employee table. IsSub NULL or 0 selects
                 ' employees, and -1 selects vendors, so the same QBLinkID can be counted under one
                 ' and not the other.
-                aSQLstring = "SELECT Count(*) FROM Employee WHERE (IsSub IS NULL Or IsSub = 0) AND QBLinkID = '" & Replace(pQBLInkID, "'", "''") & "';"
+                aSQLstring = "SELECT Count(*) FROM Employee WHERE (IsSub IS NULL Or IsSub = 0) AND QBLinkID = '" & Replace(pQBLinkID, "'", "''") & "';"
             Case "VENDOR"
-                aSQLstring = "SELECT Count(*) FROM Employee WHERE (IsSub = -1) AND QBLinkID = '" & Replace(pQBLInkID, "'", "''") & "';"
+                aSQLstring = "SELECT Count(*) FROM Employee WHERE (IsSub = -1) AND QBLinkID = '" & Replace(pQBLinkID, "'", "''") & "';"
             Case "ACTIVITY"
-                aSQLstring = "SELECT Count(*) FROM Activity WHERE QBLinkID = '" & Replace(pQBLInkID, "'", "''") & "';"
+                aSQLstring = "SELECT Count(*) FROM Activity WHERE QBLinkID = '" & Replace(pQBLinkID, "'", "''") & "';"
             Case "EXPENSE"
-                aSQLstring = "SELECT Count(*) FROM Expense WHERE QBLinkID = '" & Replace(pQBLInkID, "'", "''") & "';"
+                aSQLstring = "SELECT Count(*) FROM Expense WHERE QBLinkID = '" & Replace(pQBLinkID, "'", "''") & "';"
             Case "INVOICE"
                 ' Invoices and payments share TransactionTable and are told apart only by PayID:
                 ' NULL for an invoice, non-NULL for a payment.
-                aSQLstring = "SELECT Count(*) FROM TransactionTable WHERE (PayID IS NULL) AND QBLinkID = '" & Replace(pQBLInkID, "'", "''") & "';"
+                aSQLstring = "SELECT Count(*) FROM TransactionTable WHERE (PayID IS NULL) AND QBLinkID = '" & Replace(pQBLinkID, "'", "''") & "';"
             Case "PAYMENT"
-                aSQLstring = "SELECT Count(*) FROM TransactionTable WHERE (PayID IS NOT NULL) AND QBLinkID = '" & Replace(pQBLInkID, "'", "''") & "';"
+                aSQLstring = "SELECT Count(*) FROM TransactionTable WHERE (PayID IS NOT NULL) AND QBLinkID = '" & Replace(pQBLinkID, "'", "''") & "';"
             Case "TIMEENTRY"
-                aSQLstring = "SELECT Count(*) FROM TimeEntry WHERE QBLinkID = '" & Replace(pQBLInkID, "'", "''") & "';"
+                aSQLstring = "SELECT Count(*) FROM TimeEntry WHERE QBLinkID = '" & Replace(pQBLinkID, "'", "''") & "';"
         End Select
 
         Try
