@@ -1,10 +1,6 @@
 Option Explicit On
 
-Imports System.Data.SqlClient
-Imports System.Security.Cryptography
 Imports Infragistics.Win.UltraWinGrid
-Imports Infragistics.Win.UltraWinToolbars
-Imports Microsoft.VisualBasic
 
 
 Partial Public Class clsIXRERIXProcs
@@ -20,7 +16,6 @@ Partial Public Class clsIXRERIXProcs
                                      ByRef grdQuickBooksUnLinked As Infragistics.Win.UltraWinGrid.UltraGrid) As Boolean
         Dim i_Row As Int32
         Dim ultRow As UltraGridRow
-        Dim Status As Int32
         Dim blnCompleted As Boolean
         Dim strSQL As String
         Dim i_DelRow As Integer
